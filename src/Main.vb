@@ -647,8 +647,8 @@ Class Main
 
         Dim files As IEnumerable(Of String)
 
-        ' Only file-system feeds are extracted here. The copy below reads SrcPath & "content\"
-        ' whatever kind of feed was used.
+        ' Only file-system feeds are extracted here, side by side into "<id>.<version>\", which
+        ' SrcPath then names. The copy below reads SrcPath & "content\".
         If (service_repo.PackageSource.SourceUri.IsFile) Then
 
             'Local repo!
@@ -662,6 +662,7 @@ Class Main
 
 
             files = PackageExtractor.ExtractPackageAsync(downloadResult.PackageSource, downloadResult.PackageStream, packagePathResolver, extractionContext, CancellationToken.None).Result
+            SrcPath = Path & packagePathResolver.GetPackageDirectoryName(packageIdentity) & "\"
         End If
 
         Console.WriteLine("Installing service...")
@@ -698,7 +699,7 @@ Class Main
         Dim installerPath As String = TargetDirectory & ServiceName & ".exe"
         Dim installerProcess As Process
         installerProcess = New Process
-        installerProcess.StartInfo.WorkingDirectory = TargetDirectory
+        installerProcess.StartInfo.WorkingDirectory = ServicePath
         installerProcess.StartInfo.FileName = installerPath
         installerProcess.StartInfo.Arguments = "/i"
         installerProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
