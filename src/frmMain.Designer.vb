@@ -47,7 +47,7 @@ Partial Class frmMain
         Me.txtMailHost = New System.Windows.Forms.TextBox()
         Me.txtMailUser = New System.Windows.Forms.TextBox()
         Me.txtMailPass = New System.Windows.Forms.TextBox()
-        Me.numMailPort = New System.Windows.Forms.NumericUpDown()
+        Me.txtMailPort = New System.Windows.Forms.TextBox()
         Me.chkMailSSL = New System.Windows.Forms.CheckBox()
         Me.chkDBCreate = New System.Windows.Forms.CheckBox()
         Me.btnInstall = New System.Windows.Forms.Button()
@@ -111,8 +111,7 @@ Partial Class frmMain
         Me.AddField("Mail user", Me.txtMailUser)
         Me.txtMailPass.UseSystemPasswordChar = True
         Me.AddField("Mail password", Me.txtMailPass)
-        Me.numMailPort.Maximum = New Decimal(New Integer() {65535, 0, 0, 0})
-        Me.AddField("Mail port", Me.numMailPort)
+        Me.AddField("Mail port", Me.txtMailPort)
         Me.AddField("Mail SSL", Me.chkMailSSL)
         '
         'chkDBCreate
@@ -186,7 +185,7 @@ Partial Class frmMain
     Friend WithEvents txtMailHost As System.Windows.Forms.TextBox
     Friend WithEvents txtMailUser As System.Windows.Forms.TextBox
     Friend WithEvents txtMailPass As System.Windows.Forms.TextBox
-    Friend WithEvents numMailPort As System.Windows.Forms.NumericUpDown
+    Friend WithEvents txtMailPort As System.Windows.Forms.TextBox
     Friend WithEvents chkMailSSL As System.Windows.Forms.CheckBox
     Friend WithEvents chkDBCreate As System.Windows.Forms.CheckBox
     Friend WithEvents btnInstall As System.Windows.Forms.Button

@@ -48,7 +48,7 @@ Public Class frmMain
         txtMailHost.Text = mailHost
         txtMailUser.Text = mailUser
         txtMailPass.Text = mailPass
-        numMailPort.Value = mailPort
+        txtMailPort.Text = mailPort.ToString()
         chkMailSSL.Checked = mailSSL
     End Sub
 
@@ -86,7 +86,7 @@ Public Class frmMain
             If (hasher.VerifyHashedPassword(passwordHash, txtAdminPassword.Text) <> PasswordVerificationResult.Success) Then
                 Throw New InvalidOperationException("Error hashing password")
             End If
-            Dim installAdditionalData As String = FlexyGoInstallerUtil.getInstallAdditionalData(passwordHash, txtConfDBHost.Text, txtConfDBuser.Text, txtConfDBpassword.Text, txtConfDB.Text, txtDataDBHost.Text, txtDataDBuser.Text, txtDataDBpassword.Text, txtDataDB.Text, txtErpDBHost.Text, txtErpDBuser.Text, txtErpDBpassword.Text, txtErpDB.Text, txtMailAdmin.Text, txtMailHost.Text, txtMailPass.Text, numMailPort.Value.ToString(), txtMailUser.Text, chkMailSSL.Checked)
+            Dim installAdditionalData As String = FlexyGoInstallerUtil.getInstallAdditionalData(passwordHash, txtConfDBHost.Text, txtConfDBuser.Text, txtConfDBpassword.Text, txtConfDB.Text, txtDataDBHost.Text, txtDataDBuser.Text, txtDataDBpassword.Text, txtDataDB.Text, txtErpDBHost.Text, txtErpDBuser.Text, txtErpDBpassword.Text, txtErpDB.Text, txtMailAdmin.Text, txtMailHost.Text, txtMailPass.Text, txtMailPort.Text, txtMailUser.Text, chkMailSSL.Checked)
 
             ShowStatus("Installing application...")
             instance.InstallApplication(txtProjectName.Text, txtSite.Text, txtPhisicalPath.Text, txtVirtualPath.Text, txtApplicationName.Text, txtAppPackageURL.Text, version.OriginalVersion, txtConfDB.Text, installAdditionalData, False, False)

@@ -8,6 +8,7 @@ Imports System.Net.Sockets
 ''' stubs/ as the README does; the installer runs in it as a process under Mono.
 ''' </summary>
 Public Class Sandbox
+    Implements IDisposable
 
     Public Shared ReadOnly RepoRoot As String = FindRepoRoot(AppDomain.CurrentDomain.BaseDirectory)
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "flexygo-tests-" & Guid.NewGuid().ToString("N"))
@@ -54,6 +55,10 @@ Public Class Sandbox
         start.EnvironmentVariables("XDG_CONFIG_HOME") = Root
         Return start
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Root, True)
+    End Sub
 
     Private Shared Function FindRepoRoot(folder As String) As String
         Do Until Directory.Exists(Path.Combine(folder, "stubs"))
