@@ -359,7 +359,7 @@ Class Main
                 If ServicePath = "" Then
                     ServicePath = "C:\Program Files (x86)\FlexyGoService"
                 End If
-                UnatendedInstall(ServiceName, pProjectName, pSite, pPhysicalPath, pVirtualPath, ApplicationName, appPackageURL, ApplicationVersion, confDB, adminPassword, confDBHost, confDBuser, confDBpassword, dataDBHost, dataDBuser, dataDBpassword, dataDB, erpDBHost, erpDBuser, erpDBpassword, erpDB, mailAdmin, mailHost, mailPass, mailPort.ToString(), mailUser, mailSSL, ServicePath)
+                UnatendedInstall(ServiceName, pProjectName, pSite, pPhysicalPath, pVirtualPath, ApplicationName, appPackageURL, srvPackageURL, ApplicationVersion, confDB, adminPassword, confDBHost, confDBuser, confDBpassword, dataDBHost, dataDBuser, dataDBpassword, dataDB, erpDBHost, erpDBuser, erpDBpassword, erpDB, mailAdmin, mailHost, mailPass, mailPort.ToString(), mailUser, mailSSL, ServicePath)
             ElseIf (unatendedUninstall = True) Then
                 'Uninstall command
                 If pSite = "" Then
@@ -489,7 +489,7 @@ Class Main
                          pSite As String,
                          pPhysicalPath As String,
                          pVirtualPath As String,
-                         ApplicationName As String, appPackageURL As String, ApplicationVersion As String, pSqlConfDbName As String, adminPassword As String, txtSQLConfInstance As String, txtSQLConfUser As String, txtSQLCnfPassword As String, txtSQLDataInstance As String, txtSQLDataUser As String, txtSQLDataPassword As String, txtSqlDataDBName As String, txtSQLERPInstance As String, txtSQLERPUser As String, txtSQLERPPassword As String, txtSqlERPDBName As String, txtSMTPMail As String, txtSMTPServer As String, txtSMTPPassword As String, txtSMTPPort As String, txtSMTPUser As String, chkSMTPSSL As Boolean, ServicePath As String)
+                         ApplicationName As String, appPackageURL As String, srvPackageURL As String, ApplicationVersion As String, pSqlConfDbName As String, adminPassword As String, txtSQLConfInstance As String, txtSQLConfUser As String, txtSQLCnfPassword As String, txtSQLDataInstance As String, txtSQLDataUser As String, txtSQLDataPassword As String, txtSqlDataDBName As String, txtSQLERPInstance As String, txtSQLERPUser As String, txtSQLERPPassword As String, txtSqlERPDBName As String, txtSMTPMail As String, txtSMTPServer As String, txtSMTPPassword As String, txtSMTPPort As String, txtSMTPUser As String, chkSMTPSSL As Boolean, ServicePath As String)
 
         Try
             AttachConsole(-1)
@@ -533,9 +533,9 @@ Class Main
 
             If ServiceExePath = "" Then
                 ' Reached only when no service with this name is registered. The service package
-                ' is looked up on appPackageURL, and the returned exe path takes the place of the
+                ' is looked up on srvPackageURL, and the returned exe path takes the place of the
                 ' WMI PathName.
-                ServiceExePath = InstallService(ServicePath, ServiceName, appPackageURL)
+                ServiceExePath = InstallService(ServicePath, ServiceName, srvPackageURL)
             End If
 
             Console.WriteLine("Getting service instance...")

@@ -1,4 +1,4 @@
-''' <summary>Drives frmMain in this process, set up as Main sets it up; needs a display (Xvfb).</summary>
+''' <summary>Drives frmMain, and UnatendedInstall, in this process, set up as Main sets them up; needs a display (Xvfb).</summary>
 Public Class FormTests
     Implements IClassFixture(Of Sandbox)
 
@@ -48,6 +48,19 @@ Public Class FormTests
     <Fact>
     Public Sub Install_OfAnApplicationTheFeedLacks_ShowsTheError()
         Assert.Equal("Installation error: Package NoSuchApp not found on repository " & sandbox.Feed, Install("NoSuchApp", False, ""))
+    End Sub
+
+    <Fact>
+    Public Sub UnatendedInstall_TakesTheServiceFromTheServiceFeed()
+        ' Only the config sets the two feeds apart (/r sets both), so this calls UnatendedInstall as Main does.
+        Dim serviceFeed As String = Path.Combine(sandbox.Root, "service-feed")
+        sandbox.Run("bash", Path.Combine(Sandbox.RepoRoot, "stubs", "make-feed.sh"), serviceFeed, "OwnFeedService", "TestApp")
+        Dim standardOutput As TextWriter = Console.Out
+        Dim output As New StringWriter()
+        Console.SetOut(output)
+        Main.UnatendedInstall("OwnFeedService", "Demo", "Default Web Site", Path.Combine(sandbox.Root, "unattended-web"), "", "TestApp", sandbox.Feed, serviceFeed, "", "", "pw", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "25", "", False, Path.Combine(sandbox.Root, "own-feed-service"))
+        Console.SetOut(standardOutput)
+        Assert.Contains("Installation successful", output.ToString())
     End Sub
 
 End Class

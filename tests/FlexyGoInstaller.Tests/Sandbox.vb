@@ -37,7 +37,7 @@ Public Class Sandbox
         Return server
     End Function
 
-    Private Function Run(fileName As String, ParamArray args As String()) As (ExitCode As Integer, Output As String)
+    Public Function Run(fileName As String, ParamArray args As String()) As (ExitCode As Integer, Output As String)
         Using started As Process = Process.Start(StartInfo(fileName, args))
             Dim output As Task(Of String) = started.StandardOutput.ReadToEndAsync()
             Dim errors As String = started.StandardError.ReadToEnd()
