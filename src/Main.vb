@@ -432,17 +432,19 @@ Class Main
             Console.WriteLine("Searching service...")
 
             ServicePath = ""
-            Dim searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service")
-            Dim collection = searcher.Get()
-            For Each wmiObj In collection
-                ' Service names are compared case-insensitively, and the first match wins.
-                ' PathName is the registered command line; its quotes are stripped so it can be
-                ' used as a file path.
-                If wmiObj("Name").ToString.ToLower.Equals(ServiceName.ToLower) Then
-                    ServicePath = wmiObj("PathName").ToString().Replace("""", "")
-                    Exit For
-                End If
-            Next
+            Using searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service"), collection = searcher.Get()
+                For Each wmiObj In collection
+                    Using wmiObj
+                        ' Service names are compared case-insensitively, and the first match wins.
+                        ' PathName is the registered command line; its quotes are stripped so it can be
+                        ' used as a file path.
+                        If wmiObj("Name").ToString.ToLower.Equals(ServiceName.ToLower) Then
+                            ServicePath = wmiObj("PathName").ToString().Replace("""", "")
+                            Exit For
+                        End If
+                    End Using
+                Next
+            End Using
 
 
             Console.WriteLine("Getting service instance...")
@@ -520,15 +522,17 @@ Class Main
             Console.WriteLine("Searching service...")
 
             ServiceExePath = ""
-            Dim searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service")
-            Dim collection = searcher.Get()
-            For Each wmiObj In collection
-                ' Same lookup as in UninstallApplication.
-                If wmiObj("Name").ToString.ToLower.Equals(ServiceName.ToLower) Then
-                    ServiceExePath = wmiObj("PathName").ToString().Replace("""", "")
-                    Exit For
-                End If
-            Next
+            Using searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service"), collection = searcher.Get()
+                For Each wmiObj In collection
+                    Using wmiObj
+                        ' Same lookup as in UninstallApplication.
+                        If wmiObj("Name").ToString.ToLower.Equals(ServiceName.ToLower) Then
+                            ServiceExePath = wmiObj("PathName").ToString().Replace("""", "")
+                            Exit For
+                        End If
+                    End Using
+                Next
+            End Using
 
 
             If ServiceExePath = "" Then
@@ -664,6 +668,7 @@ Class Main
             files = PackageExtractor.ExtractPackageAsync(downloadResult.PackageSource, downloadResult.PackageStream, packagePathResolver, extractionContext, CancellationToken.None).Result
             SrcPath = Path & packagePathResolver.GetPackageDirectoryName(packageIdentity) & "\"
         End If
+        downloadResult.Dispose()
 
         Console.WriteLine("Installing service...")
 
@@ -729,8 +734,9 @@ Class Main
         If Not svc.Status = ServiceControllerStatus.Running Then
             svc.Start()
             svc.Refresh()
-            ' WaitForStatus has no timeout here, so it blocks until the service reports Running.
-            svc.WaitForStatus(ServiceControllerStatus.Running)
+            ' A service that does not report Running within a minute ends the install with a
+            ' timeout error.
+            svc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromMinutes(1))
         End If
 
         svc.Close()

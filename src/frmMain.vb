@@ -72,9 +72,17 @@ Public Class frmMain
             If version Is Nothing Then Throw New ArgumentException("Package " & txtApplicationName.Text & " not found on repository " & txtAppPackageURL.Text)
 
             ShowStatus("Searching service...")
-            Dim servicePath As String = (From service In New ManagementObjectSearcher("SELECT * FROM Win32_Service").Get().Cast(Of ManagementObject)()
-                                         Where service("Name").ToString().ToLower() = txtServiceName.Text.ToLower()
-                                         Select service("PathName").ToString().Replace("""", "")).FirstOrDefault()
+            Dim servicePath As String = Nothing
+            Using searcher As New ManagementObjectSearcher("SELECT * FROM Win32_Service"), services As ManagementObjectCollection = searcher.Get()
+                For Each service As ManagementObject In services
+                    Using service
+                        If service("Name").ToString().ToLower() = txtServiceName.Text.ToLower() Then
+                            servicePath = service("PathName").ToString().Replace("""", "")
+                            Exit For
+                        End If
+                    End Using
+                Next
+            End Using
             If servicePath Is Nothing Then
                 ShowStatus("Installing service...")
                 servicePath = Main.InstallService(txtServicePath.Text, txtServiceName.Text, txtSrvPackageURL.Text)

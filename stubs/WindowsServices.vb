@@ -8,12 +8,13 @@ Namespace Global.System.Management
 
     ''' <summary>Answers "SELECT * FROM Win32_Service" with the registered services.</summary>
     Public Class ManagementObjectSearcher
+        Inherits ComponentModel.Component
 
         Public Sub New(queryString As String)
         End Sub
 
-        Public Function [Get]() As List(Of ManagementObject)
-            Dim services As New List(Of ManagementObject)
+        Public Function [Get]() As ManagementObjectCollection
+            Dim services As New ManagementObjectCollection
             Using servicesKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services")
                 If servicesKey Is Nothing Then Return services
                 For Each name As String In servicesKey.GetSubKeyNames()
@@ -27,7 +28,18 @@ Namespace Global.System.Management
 
     End Class
 
+    ''' <summary>The services that Get found; Dispose has nothing to release here.</summary>
+    Public Class ManagementObjectCollection
+        Inherits List(Of ManagementObject)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+
+    End Class
+
     Public Class ManagementObject
+        Inherits ComponentModel.Component
 
         Private ReadOnly properties As Dictionary(Of String, Object)
 
@@ -78,8 +90,10 @@ Namespace Global.System.ServiceProcess
         Public Sub Refresh()
         End Sub
 
-        Public Sub WaitForStatus(desiredStatus As ServiceControllerStatus)
+        Public Sub WaitForStatus(desiredStatus As ServiceControllerStatus, timeout As TimeSpan)
+            Dim deadline As DateTime = DateTime.Now.Add(timeout)
             Do While Status <> desiredStatus
+                If DateTime.Now > deadline Then Throw New TimeoutException("Time out has expired and the operation has not been completed.")
                 Threading.Thread.Sleep(250)
             Loop
         End Sub
