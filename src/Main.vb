@@ -428,10 +428,10 @@ Class Main
         Try
             AttachConsole(-1)
 
-            Dim ServicePath As String
+            Dim ServiceExePath As String
             Console.WriteLine("Searching service...")
 
-            ServicePath = ""
+            ServiceExePath = ""
             Using searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service"), collection = searcher.Get()
                 For Each wmiObj In collection
                     Using wmiObj
@@ -439,7 +439,7 @@ Class Main
                         ' PathName is the registered command line; its quotes are stripped so it can be
                         ' used as a file path.
                         If wmiObj("Name").ToString.ToLower.Equals(ServiceName.ToLower) Then
-                            ServicePath = wmiObj("PathName").ToString().Replace("""", "")
+                            ServiceExePath = wmiObj("PathName").ToString().Replace("""", "")
                             Exit For
                         End If
                     End Using
@@ -449,7 +449,7 @@ Class Main
 
             Console.WriteLine("Getting service instance...")
 
-            Dim instance = FlexyGoInstallerUtil.getServiceInstance(ServicePath)
+            Dim instance = FlexyGoInstallerUtil.getServiceInstance(ServiceExePath)
 
             Dim methodName As String = "UninstallApplication"
             ' These six arguments are matched by position to UninstallApplication on the service,
@@ -464,7 +464,7 @@ Class Main
             instance.GetType().GetMethod(methodName).Invoke(instance, parameters)
 
             Console.WriteLine("Uninstalling application...")
-            Dim ErrMsg As String = FlexyGoInstallerUtil.waitForInstall(Nothing, instance, ServicePath, 600, pSite, pPhysicalPath)
+            Dim ErrMsg As String = FlexyGoInstallerUtil.waitForInstall(Nothing, instance, ServiceExePath, 600, pSite, pPhysicalPath)
             If ErrMsg IsNot Nothing Then
                 If ErrMsg.Length > 0 Then
                     Throw New Exception("Uninstall ERROR" & vbCrLf & ErrMsg & vbCrLf)
@@ -491,7 +491,7 @@ Class Main
                          pSite As String,
                          pPhysicalPath As String,
                          pVirtualPath As String,
-                         ApplicationName As String, appPackageURL As String, srvPackageURL As String, ApplicationVersion As String, pSqlConfDbName As String, adminPassword As String, txtSQLConfInstance As String, txtSQLConfUser As String, txtSQLCnfPassword As String, txtSQLDataInstance As String, txtSQLDataUser As String, txtSQLDataPassword As String, txtSqlDataDBName As String, txtSQLERPInstance As String, txtSQLERPUser As String, txtSQLERPPassword As String, txtSqlERPDBName As String, txtSMTPMail As String, txtSMTPServer As String, txtSMTPPassword As String, txtSMTPPort As String, txtSMTPUser As String, chkSMTPSSL As Boolean, ServicePath As String)
+                         ApplicationName As String, appPackageURL As String, srvPackageURL As String, ApplicationVersion As String, confDB As String, adminPassword As String, confDBHost As String, confDBuser As String, confDBpassword As String, dataDBHost As String, dataDBuser As String, dataDBpassword As String, dataDB As String, erpDBHost As String, erpDBuser As String, erpDBpassword As String, erpDB As String, mailAdmin As String, mailHost As String, mailPass As String, mailPort As String, mailUser As String, mailSSL As Boolean, ServicePath As String)
 
         Try
             AttachConsole(-1)
@@ -559,7 +559,7 @@ Class Main
             End If
             ' The database and mail settings travel as a single string built from these values.
             ' Values never set on the command line arrive as empty strings.
-            Dim installAdditionalData As String = FlexyGoInstallerUtil.getInstallAdditionalData(passwordHash, txtSQLConfInstance, txtSQLConfUser, txtSQLCnfPassword, pSqlConfDbName, txtSQLDataInstance, txtSQLDataUser, txtSQLDataPassword, txtSqlDataDBName, txtSQLERPInstance, txtSQLERPUser, txtSQLERPPassword, txtSqlERPDBName, txtSMTPMail, txtSMTPServer, txtSMTPPassword, txtSMTPPort, txtSMTPUser, chkSMTPSSL)
+            Dim installAdditionalData As String = FlexyGoInstallerUtil.getInstallAdditionalData(passwordHash, confDBHost, confDBuser, confDBpassword, confDB, dataDBHost, dataDBuser, dataDBpassword, dataDB, erpDBHost, erpDBuser, erpDBpassword, erpDB, mailAdmin, mailHost, mailPass, mailPort, mailUser, mailSSL)
 
             ' These eleven arguments are matched by position to InstallApplication on the service.
             ' Their count, order and types must follow that method.
@@ -571,7 +571,7 @@ Class Main
                 ApplicationName,
                 appPackageURL,
                 ApplicationVersion,
-                pSqlConfDbName,
+                confDB,
                 installAdditionalData,
                 False, 'Install prerelease
                 False 'Install core only
