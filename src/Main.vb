@@ -24,7 +24,7 @@ Imports System.Management
 Class Main
 
     Declare Function AttachConsole Lib "kernel32.dll" (ByVal dwProcessId As Int32) As Boolean
-    Declare Function FreeConsole Lib "kernel32.dll" Alias "FreeConsole" () As Boolean
+    Declare Function FreeConsole Lib "kernel32.dll" () As Boolean
 
     ''' <summary>
     ''' Single entry point for console and GUI use. A lone "/?" or "/boss" prints to the parent
@@ -351,7 +351,7 @@ Class Main
             ' may have to be loaded through that handler. Those methods are compiled on their
             ' first call, so moving such a call above the handler can fail to load. When both
             ' /unatended and /uninstall are given, only the install runs.
-            If (runUnatendedInstall = True) Then
+            If runUnatendedInstall Then
                 'Unnatended install
                 If pSite = "" Then
                     pSite = "Default Web Site"
@@ -360,7 +360,7 @@ Class Main
                     ServicePath = "C:\Program Files (x86)\FlexyGoService"
                 End If
                 UnatendedInstall(ServiceName, pProjectName, pSite, pPhysicalPath, pVirtualPath, ApplicationName, appPackageURL, srvPackageURL, ApplicationVersion, confDB, adminPassword, confDBHost, confDBuser, confDBpassword, dataDBHost, dataDBuser, dataDBpassword, dataDB, erpDBHost, erpDBuser, erpDBpassword, erpDB, mailAdmin, mailHost, mailPass, mailPort.ToString(), mailUser, mailSSL, ServicePath)
-            ElseIf (unatendedUninstall = True) Then
+            ElseIf unatendedUninstall Then
                 'Uninstall command
                 If pSite = "" Then
                     pSite = "Default Web Site"
@@ -428,10 +428,9 @@ Class Main
         Try
             AttachConsole(-1)
 
-            Dim ServiceExePath As String
             Console.WriteLine("Searching service...")
 
-            ServiceExePath = ""
+            Dim ServiceExePath As String = ""
             Using searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service"), collection = searcher.Get()
                 For Each wmiObj In collection
                     Using wmiObj
@@ -513,15 +512,14 @@ Class Main
                 ' OriginalVersion throws, which is reported as an installation error.
                 ' OriginalVersion keeps the feed's own spelling of the version, and that text is
                 ' what InstallApplication receives.
-                ApplicationVersion = CType(resource.GetAllVersionsAsync(ApplicationName, cache, NullLogger.Instance, CancellationToken.None).Result.Where(Function(version) Not version.IsPrerelease).OrderByDescending(Function(version) version.Version).FirstOrDefault(), NuGetVersion).OriginalVersion.ToString()
+                ApplicationVersion = resource.GetAllVersionsAsync(ApplicationName, cache, NullLogger.Instance, CancellationToken.None).Result.Where(Function(version) Not version.IsPrerelease).OrderByDescending(Function(version) version.Version).FirstOrDefault().OriginalVersion
                 Console.WriteLine("Installing version " & ApplicationVersion)
 
             End If
 
-            Dim ServiceExePath As String
             Console.WriteLine("Searching service...")
 
-            ServiceExePath = ""
+            Dim ServiceExePath As String = ""
             Using searcher = New ManagementObjectSearcher("SELECT * FROM Win32_Service"), collection = searcher.Get()
                 For Each wmiObj In collection
                     Using wmiObj
@@ -640,16 +638,12 @@ Class Main
         ' With ServiceName "MyService" and version 2.1.0 this is
         ' "%APPDATA%\FlexyGoInstaller\MyService\2.1.0\". The copy below expects the package files
         ' under its "content\" subfolder.
-        Dim SrcPath As String = Path & ServiceName & "\" & ServiceVersion.OriginalVersion.ToString() & "\"
+        Dim SrcPath As String = Path & ServiceName & "\" & ServiceVersion.OriginalVersion & "\"
         Dim packageIdentity As PackageIdentity = New PackageIdentity(ServiceName, ServiceVersion)
         Dim downloadContext As PackageDownloadContext = New PackageDownloadContext(New SourceCacheContext())
-        Dim downloadResult As DownloadResourceResult
-
         ' Task.Run starts the download from the thread pool, so its continuations are not tied to
         ' the caller's synchronization context while .Result blocks.
-        downloadResult = Task.Run(Function() PackageDownloader.GetDownloadResourceResultAsync(service_repo, packageIdentity, downloadContext, Path, NullLogger.Instance, CancellationToken.None)).Result
-
-        Dim files As IEnumerable(Of String)
+        Dim downloadResult As DownloadResourceResult = Task.Run(Function() PackageDownloader.GetDownloadResourceResultAsync(service_repo, packageIdentity, downloadContext, Path, NullLogger.Instance, CancellationToken.None)).Result
 
         ' Only file-system feeds are extracted here, side by side into "<id>.<version>\", which
         ' SrcPath then names. The copy below reads SrcPath & "content\".
@@ -665,7 +659,7 @@ Class Main
                 logger:=NullLogger.Instance)
 
 
-            files = PackageExtractor.ExtractPackageAsync(downloadResult.PackageSource, downloadResult.PackageStream, packagePathResolver, extractionContext, CancellationToken.None).Result
+            PackageExtractor.ExtractPackageAsync(downloadResult.PackageSource, downloadResult.PackageStream, packagePathResolver, extractionContext, CancellationToken.None).Wait()
             SrcPath = Path & packagePathResolver.GetPackageDirectoryName(packageIdentity) & "\"
         End If
         downloadResult.Dispose()
@@ -702,8 +696,7 @@ Class Main
         ' service under that same name, because the ServiceController below looks it up by
         ' ServiceName.
         Dim installerPath As String = TargetDirectory & ServiceName & ".exe"
-        Dim installerProcess As Process
-        installerProcess = New Process
+        Dim installerProcess As New Process
         installerProcess.StartInfo.WorkingDirectory = ServicePath
         installerProcess.StartInfo.FileName = installerPath
         installerProcess.StartInfo.Arguments = "/i"
@@ -755,10 +748,7 @@ Class Main
     Public Shared Function ReadConfig() As InstallerConfig
 
         Dim serializer As XmlSerializer = New XmlSerializer(GetType(InstallerConfig))
-        Dim InputText As String
-
-        InputText = My.Resources.config
-        Using reader As TextReader = New StringReader(InputText)
+        Using reader As TextReader = New StringReader(My.Resources.config)
             Return CType(serializer.Deserialize(reader), InstallerConfig)
         End Using
 
