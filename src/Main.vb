@@ -376,7 +376,7 @@ Class Main
                 ' resources, and an unknown name leaves the picture empty.
                 frmMain.BackColor = System.Drawing.ColorTranslator.FromHtml(config.backColor)
                 frmMain.picFlexyGo.Image = CType(My.Resources.ResourceManager.GetObject(config.logo), Bitmap)
-                frmMain.Label1.Text = "Welcome to the " & config.tradeMark & " installer"
+                frmMain.lblWelcome.Text = "Welcome to the " & config.tradeMark & " installer"
 
                 frmMain.ServiceName = ServiceName
                 frmMain.ApplicationName = ApplicationName

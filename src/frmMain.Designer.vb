@@ -19,7 +19,7 @@ Partial Class frmMain
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.picFlexyGo = New System.Windows.Forms.PictureBox()
-        Me.Label1 = New System.Windows.Forms.Label()
+        Me.lblWelcome = New System.Windows.Forms.Label()
         Me.tblFields = New System.Windows.Forms.TableLayoutPanel()
         Me.txtServiceName = New System.Windows.Forms.TextBox()
         Me.txtApplicationName = New System.Windows.Forms.TextBox()
@@ -62,12 +62,12 @@ Partial Class frmMain
         Me.picFlexyGo.Size = New System.Drawing.Size(200, 60)
         Me.picFlexyGo.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
         '
-        'Label1
+        'lblWelcome
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Font = New System.Drawing.Font(Me.Font.FontFamily, 12.0!, System.Drawing.FontStyle.Bold)
-        Me.Label1.Location = New System.Drawing.Point(12, 80)
-        Me.Label1.Name = "Label1"
+        Me.lblWelcome.AutoSize = True
+        Me.lblWelcome.Font = New System.Drawing.Font(Me.Font.FontFamily, 12.0!, System.Drawing.FontStyle.Bold)
+        Me.lblWelcome.Location = New System.Drawing.Point(12, 80)
+        Me.lblWelcome.Name = "lblWelcome"
         '
         'tblFields: one row for each value, its caption and its input
         '
@@ -138,7 +138,7 @@ Partial Class frmMain
         'frmMain
         '
         Me.ClientSize = New System.Drawing.Size(560, 646)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.picFlexyGo, Me.Label1, Me.tblFields, Me.chkDBCreate, Me.btnInstall, Me.lblStatus})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.picFlexyGo, Me.lblWelcome, Me.tblFields, Me.chkDBCreate, Me.btnInstall, Me.lblStatus})
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.Name = "frmMain"
@@ -157,7 +157,7 @@ Partial Class frmMain
     End Sub
 
     Friend WithEvents picFlexyGo As System.Windows.Forms.PictureBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblWelcome As System.Windows.Forms.Label
     Friend WithEvents tblFields As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents txtServiceName As System.Windows.Forms.TextBox
     Friend WithEvents txtApplicationName As System.Windows.Forms.TextBox
